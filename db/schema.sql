@@ -1,0 +1,63 @@
+-- Laundry module tables that the Dress Making Request - Tailor page reads and writes (PostgreSQL).
+CREATE TABLE IF NOT EXISTS HOSPITAL (
+    HSP_CODE    varchar(10) PRIMARY KEY,
+    HSP_DECIMAL integer NOT NULL DEFAULT 2
+);
+-- The hospital whose decimal count rates are shown with.
+INSERT INTO HOSPITAL (HSP_CODE, HSP_DECIMAL) VALUES ('H01', 2) ON CONFLICT DO NOTHING;
+
+CREATE TABLE IF NOT EXISTS LL_PARAMETER (
+    PRM_MHCODE            varchar(10) PRIMARY KEY,
+    PRM_CANCELFROMMASTER  char(1) NOT NULL DEFAULT 'Y'
+);
+
+CREATE TABLE IF NOT EXISTS LL_CANCELREASON (
+    RS_CODE  varchar(10) PRIMARY KEY,
+    RSC_DESC varchar(200) NOT NULL
+);
+
+CREATE TABLE IF NOT EXISTS LL_TAILOR (
+    TLR_CODE varchar(20) PRIMARY KEY,
+    TLR_NAME varchar(200) NOT NULL
+);
+
+CREATE TABLE IF NOT EXISTS LL_ITEM (
+    ITM_CODE          varchar(20) PRIMARY KEY,
+    ITM_NAME          varchar(200) NOT NULL,
+    ITM_TAILORINGRATE numeric NOT NULL DEFAULT 0,
+    ITM_REQPERITEM    numeric NOT NULL DEFAULT 0
+);
+
+CREATE TABLE IF NOT EXISTS LL_DOCNUMBER (
+    DOC_TYPE   integer PRIMARY KEY,
+    DOC_LASTNO integer NOT NULL DEFAULT 0
+);
+-- Type 5 numbers the dress making requests to tailors.
+INSERT INTO LL_DOCNUMBER (DOC_TYPE, DOC_LASTNO) VALUES (5, 0) ON CONFLICT DO NOTHING;
+
+CREATE TABLE IF NOT EXISTS LL_DRESSMAKINGREQ_HDR (
+    DMRN_SERIAL        integer PRIMARY KEY,
+    DMRN_REFNO         integer NOT NULL,
+    DMRD_REFDATE       date NOT NULL,
+    DMRD_ENTRYDATE     date NOT NULL DEFAULT current_date,
+    DMRC_TLR_CODE      varchar(20) NOT NULL REFERENCES LL_TAILOR,
+    DMRC_REMARKS       varchar(500),
+    DMRC_USER          varchar(20),
+    DMRC_MHCODE        varchar(10),
+    DMRC_CANCELLED     char(1) NOT NULL DEFAULT 'N',
+    DMRC_CANCELUSER    varchar(20),
+    DMRC_CANCELREMARKS varchar(500),
+    DMRD_CANCELDATE    timestamp
+);
+
+CREATE TABLE IF NOT EXISTS LL_DRESSMAKINGREQ_DTL (
+    DRN_SERIAL         integer NOT NULL REFERENCES LL_DRESSMAKINGREQ_HDR,
+    DRN_LISTINGNO      integer NOT NULL,
+    DRC_ITEM           varchar(20) NOT NULL REFERENCES LL_ITEM,
+    DRN_QTY            numeric NOT NULL,
+    DRC_TLR_CODE       varchar(20) NOT NULL,
+    DRN_REQPERITEM     numeric,
+    DRN_TOTREQUIREMENT numeric,
+    DRC_MHCODE         varchar(10),
+    PRIMARY KEY (DRN_SERIAL, DRN_LISTINGNO)
+);
