@@ -33,12 +33,32 @@
             $('#txtCancellationRemark').toggle(!fromMaster);
             $('#divCancel').dialog({ modal: true, width: 420, title: 'Cancel Request', appendTo: 'form' });
         }
+        // Mono names the footer's controls rptItemSelection_ctlNN_x, where .NET names them
+        // rptItemSelection_x, the ids the page's scripts select: give them the .NET ids.
+        function setFooterIds() {
+            $('tr.entryRow [id^=rptItemSelection_ctl]').attr('id', function (i, id) { return id.replace(/_ctl\d+_/, '_'); });
+        }
+        // Picking from a lookup fills the fields that the code reads.
+        function lookup(input, list, pick) {
+            $(input).autocomplete({ minLength: 0, source: 'Lookup.ashx?list=' + list, select: function (e, ui) { pick(ui.item); } });
+        }
         function pageLoad() {
-            $('#divMessages').show();
             $('#txtDate, #txtDateSearch, #txtEntryDate').datepicker({ dateFormat: 'dd/mm/yy' });
+            lookup('#txtTailor', 'tailor', function (t) { $('#txtTailorActiveList').val(t.label); $('#txtTailorHideList').val(t.code); });
+            lookup('#txtTailorSearch', 'tailor', function (t) { $('#txtTailorActiveListSearch').val(t.label); $('#txtTailorHideListSearch').val(t.code); });
+            lookup('#rptItemSelection_txtITEMS', 'item', function (item) {
+                $('#rptItemSelection_txtITEMactiveList').val(item.label);
+                $('#rptItemSelection_txtITEMhideList').val(item.code);
+                $('#rptItemSelection_txtTailoringRate').val(item.rate);
+                $('#rptItemSelection_hidPreparedQty').val(item.reqperitem);
+            });
         }
         $(function () {
-            Sys.WebForms.PageRequestManager.getInstance().add_beginRequest(function () { $('#divMessages').empty(); });
+            setFooterIds();
+            var prm = Sys.WebForms.PageRequestManager.getInstance(), updatePanel = prm._updatePanel;
+            // After a partial postback the ids are set before the response's scripts run.
+            prm._updatePanel = function () { updatePanel.apply(this, arguments); setFooterIds(); };
+            prm.add_beginRequest(function () { $('#divMessages').empty(); });
         });
     </script>
 </head>
@@ -124,14 +144,14 @@
                             </tr>
                         </ItemTemplate>
                         <FooterTemplate>
-                            <tr class="noprint">
+                            <tr class="noprint entryRow">
                                 <td><input type="hidden" id="hidFootItemSlno" runat="server" />
                                     <input type="hidden" id="hidPreparedQty" runat="server" /></td>
                                 <td><asp:TextBox ID="txtITEMS" runat="server" Columns="30" />
                                     <input type="hidden" id="txtITEMhideList" runat="server" />
                                     <input type="hidden" id="txtITEMactiveList" runat="server" /></td>
                                 <td><asp:TextBox ID="txtRequiredQTY" runat="server" Columns="8" /></td>
-                                <td><asp:TextBox ID="txtTailoringRate" runat="server" Columns="8" /></td>
+                                <td><asp:TextBox ID="txtTailoringRate" runat="server" Columns="8" disabled="disabled" /></td>
                                 <td><asp:TextBox ID="txtRowMaterialQty" runat="server" Columns="8" /></td>
                                 <td><asp:ImageButton ID="imgAdd" runat="server" CssClass="add" ImageUrl="~/images/blank.gif" AlternateText="Add" ToolTip="Add" CommandName="AddRow" />
                                     <asp:LinkButton ID="lnkClear" runat="server" CommandName="clearBaseRow" Text="Clear" /></td>

@@ -99,6 +99,17 @@ Namespace Cylaza.Mediware.CAS.Domain
             End Using
         End Function
 
+        ''' <summary>Tailors whose name holds the term, for the page's tailor lookups.</summary>
+        Public Function LoadTailorsForLookup(ByVal term As String) As DataTable
+            Return Query("SELECT TLR_NAME AS label, TLR_CODE AS code FROM LL_TAILOR WHERE TLR_NAME ILIKE '%' || @term || '%' ORDER BY TLR_NAME", "term", term)
+        End Function
+
+        ''' <summary>Items whose name holds the term, with tailoring rate and per-item requirement, for the item lookup.</summary>
+        Public Function LoadItemsForLookup(ByVal term As String) As DataTable
+            Return Query("SELECT ITM_NAME AS label, ITM_CODE AS code, ITM_TAILORINGRATE AS rate, ITM_REQPERITEM AS reqperitem FROM LL_ITEM " &
+                         "WHERE ITM_NAME ILIKE '%' || @term || '%' ORDER BY ITM_NAME", "term", term)
+        End Function
+
         Private Shared Sub CheckForm(ByVal formName As String)
             If formName <> DressMakingRequestTailorHDR Then Throw New ArgumentException("No search for form " & formName)
         End Sub
