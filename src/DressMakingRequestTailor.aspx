@@ -26,7 +26,7 @@
             $('<div/>').addClass(kind).text(kind + ': ' + text).appendTo('#divMessages');
         }
         function forFocusingCursor() { $('#txtDate').focus(); }
-        function SetDatatable() { $('#tblSearch').DataTable({ order: [], pageLength: 25 }); }
+        function SetDatatable() { $('#rptList').DataTable({ order: [], pageLength: 25 }); }
         function showCancelBox() {
             var fromMaster = $('#hdnEnableCancelfromMaster').val() != 'N';
             $('#ddlRemarks').toggle(fromMaster);
@@ -97,7 +97,7 @@
                     <div id="divRpt" runat="server" visible="false">
                         <asp:Repeater ID="rptList" runat="server">
                             <HeaderTemplate>
-                                <table id="tblSearch" class="grid">
+                                <table id="rptList" class="grid">
                                     <thead><tr><th>Doc#</th><th>Reference Date</th><th>Entry Date</th><th>Tailor</th><th>Item</th><th>Required Qty</th><th>Rate</th></tr></thead>
                                     <tbody>
                             </HeaderTemplate>
@@ -121,7 +121,7 @@
                 <div id="divRepeater" runat="server">
                     <asp:Repeater ID="rptItemSelection" runat="server">
                         <HeaderTemplate>
-                            <table id="tblItems" class="grid">
+                            <table id="rptItemSelection" class="grid">
                                 <tr><th>SL#</th><th>Item</th><th>Required Qty</th><th>Tailoring Rate</th><th>Raw Material Qty</th><th class="noprint"></th></tr>
                         </HeaderTemplate>
                         <ItemTemplate>

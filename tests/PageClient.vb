@@ -39,10 +39,10 @@ Public Class PageClient
     ''' <summary>The full name of a field: as given, or the one ending in $name (repeater footer, rows).</summary>
     Public Function Resolve(name As String) As String
         If Fields.ContainsKey(name) OrElse name.StartsWith("__") Then Return name
-        Dim m = Regex.Match(Html, "name=""([^""]*\$" & Regex.Escape(name) & ")""")
-        If m.Success Then Return m.Groups(1).Value
-        m = Regex.Match(Html, "__doPostBack\(&#39;([^&]*\$" & Regex.Escape(name) & ")&#39;")
-        Return If(m.Success, m.Groups(1).Value, name)
+        Dim m = Regex.Matches(Html, "name=""([^""]*\$" & Regex.Escape(name) & ")""").LastOrDefault()
+        If m IsNot Nothing Then Return m.Groups(1).Value
+        Dim link = Regex.Match(Html, "__doPostBack\(&#39;([^&]*\$" & Regex.Escape(name) & ")&#39;")
+        Return If(link.Success, link.Groups(1).Value, name)
     End Function
 
     Public Function Value(name As String) As String

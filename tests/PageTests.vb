@@ -113,6 +113,108 @@ Public Class PageTests
         Assert.NotNull(page.Value("txtITEMS"))
     End Sub
 
+    ''' <summary>Saves a request with two items, the second left in the entry row; returns its Doc#.</summary>
+    Private Shared Function SaveRequest(page As PageClient, remarks As String) As Integer
+        Dim docNo = CInt(page.Value("txtDocNo"))
+        page.Fields("txtDate") = "14/12/2026"
+        page.Fields("txtRemarks") = remarks
+        AddItem(page, "Nurse Uniform", "I01", "4", "10")
+        page.Click("cmdSave", New Dictionary(Of String, String) From {{"txtITEMS", "Patient Gown"}, {"txtITEMhideList", "I03"},
+            {"txtRequiredQTY", "3"}, {"txtRowMaterialQty", "5"}, {"hidPreparedQty", "1.75"}})
+        Return docNo
+    End Function
+
+    <Fact>
+    Public Sub J7_SaveStoresHeaderAndLinesAndResets()
+        Dim page = NewRequest()
+        Dim docNo = SaveRequest(page, "it's urgent")
+        Assert.Equal({"Info: Data saved."}, page.Messages())
+        Assert.Equal(CStr(docNo + 1), page.Value("txtDocNo"))
+        Assert.Equal("", page.Value("txtTailor"))
+        Assert.Equal($"T01|it's urgent|2026-12-14|U01|HO1", CStr(PageClient.Scalar($"SELECT dmrc_tlr_code || '|' || dmrc_remarks || '|' || dmrd_refdate || '|' || dmrc_user || '|' || dmrc_mhcode FROM ll_dressmakingreq_hdr WHERE dmrn_serial = {docNo}")))
+        Assert.Equal("1 I01 4 T01 2.5 10; 2 I03 3 T01 1.75 5", CStr(PageClient.Scalar("SELECT string_agg(concat_ws(' ', drn_listingno, drc_item, drn_qty, drc_tlr_code, drn_reqperitem, drn_totrequirement), '; ' ORDER BY drn_listingno) " &
+                                                                   $"FROM ll_dressmakingreq_dtl WHERE drn_serial = {docNo}")))
+    End Sub
+
+    <Fact>
+    Public Sub J7_SaveRefusesBlankHeaderEmptyListAndBadDate()
+        Dim stored = PageClient.Scalar("SELECT count(*) FROM ll_dressmakingreq_hdr")
+        Dim page As New PageClient()
+        page.Open()
+        page.Click("cmdSave")
+        Assert.Equal({"Warning: Reference Date cannot be blank", "Warning: Tailor Name cannot be blank", "Warning: Cannot be proceed since items not included"}, page.Messages())
+        page = NewRequest()
+        page.Fields("txtDate") = "31/02/2026"
+        AddItem(page, "Nurse Uniform", "I01", "4", "10")
+        page.Click("cmdSave")
+        Assert.Equal({"Error: Invalid Transaction Date"}, page.Messages())
+        Assert.Equal(stored, PageClient.Scalar("SELECT count(*) FROM ll_dressmakingreq_hdr"))
+    End Sub
+
+    <Fact>
+    Public Sub J8_SearchFindsByEachFilter()
+        Dim page = NewRequest()
+        Dim docNo = SaveRequest(page, "")
+        page.Click("cmdSearch")
+        Assert.Contains("SetDatatable();", page.Html)
+        Assert.Contains($"lnkDocNo&#39;,&#39;&#39;)"">{docNo}</a>", page.Html)
+        Assert.Matches(">150\.00</span>", page.Html)
+        Dim today = DateTime.Today.ToString("dd/MM/yyyy")
+        For Each criterion In {("txtDocNoSearch", CStr(docNo)), ("txtTailorSearch", "ravi"), ("txtDateSearch", "14/12/2026"), ("txtEntryDate", today)}
+            page.Click("btnSearch", New Dictionary(Of String, String) From {{criterion.Item1, criterion.Item2}})
+            Assert.Contains($">{docNo}</a>", page.Html)
+            Assert.DoesNotContain(">Anna O&#39;Neil<", page.Html)
+            page.Fields(criterion.Item1) = ""
+        Next
+        page.Click("btnSearch", New Dictionary(Of String, String) From {{"txtDateSearch", "1/1"}})
+        Assert.Equal({"Error: Invalid Reference Date"}, page.Messages())
+        page.Click("btnSearch", New Dictionary(Of String, String) From {{"txtDateSearch", "01/01/1990"}})
+        Assert.Equal({"Warning: No  data found."}, page.Messages())
+    End Sub
+
+    ''' <summary>The loaded request: Doc#, date, tailor, remarks and items, with the header locked and Print and Cancel shown.</summary>
+    Private Shared Sub AssertLoaded(page As PageClient, docNo As Integer)
+        Assert.Equal({CStr(docNo), "14/12/2026", "Ravi Kumar", "T01", "it's urgent"},
+                     {page.Value("txtDocNo"), page.Value("txtDate"), page.Value("txtTailor"), page.Value("txtTailorHideList"), page.Value("txtRemarks")})
+        Assert.Equal({"1 I01 4", "2 I03 3"}, Rows(page))
+        Assert.Contains("$('#txtDate').attr('disabled', 'disabled');", page.Html)
+        Assert.Contains("$('#txtTailor').attr('disabled', 'disabled');", page.Html)
+        Assert.Contains("id=""btnPrint""", page.Html)
+        Assert.Contains("id=""cmdCancel""", page.Html)
+    End Sub
+
+    <Fact>
+    Public Sub J9_OpenFromSearchLoadsTheRequestLocked()
+        Dim page = NewRequest()
+        Dim docNo = SaveRequest(page, "it's urgent")
+        page.Click("cmdSearch")
+        page.Click(Regex.Match(page.Html, $"__doPostBack\(&#39;([^&]*)&#39;,&#39;&#39;\)"">{docNo}</a>").Groups(1).Value)
+        AssertLoaded(page, docNo)
+        page.Click("ctl01$lnkEdit")
+        Assert.Contains("$('#txtTailor').attr('disabled', 'disabled');", page.Html)
+    End Sub
+
+    <Fact>
+    Public Sub J10_OpenByAddressLoadsTheRequestLocked()
+        Dim docNo = SaveRequest(NewRequest(), "it's urgent")
+        Dim page As New PageClient()
+        page.Open($"?DoctrNo={docNo}")
+        AssertLoaded(page, docNo)
+    End Sub
+
+    <Fact>
+    Public Sub J11_CloseSearchReturnsToEntryAndClearsFilters()
+        Dim page As New PageClient()
+        page.Open()
+        page.Click("cmdSearch", New Dictionary(Of String, String) From {{"txtRemarks", "note"}})
+        page.Click("btnClose", New Dictionary(Of String, String) From {{"txtDocNoSearch", "5"}, {"txtDateSearch", "01/01/2026"}, {"txtEntryDate", "01/01/2026"}})
+        Assert.DoesNotContain("id=""SearchROW""", page.Html)
+        Assert.Contains("id=""divRepeater""", page.Html)
+        Assert.Equal("", page.Value("txtRemarks"))
+        page.Click("cmdSearch")
+        Assert.Equal({"", "", ""}, {page.Value("txtDocNoSearch"), page.Value("txtDateSearch"), page.Value("txtEntryDate")})
+    End Sub
+
     <Fact>
     Public Sub J15_WithoutSessionRedirectsToSignIn()
         Dim response = New PageClient(Nothing).Open()
