@@ -23,7 +23,7 @@
     <script>
         // Shows one message of the response; a new postback clears the earlier ones.
         function ShowError(kind, text) {
-            $('<div/>').addClass(kind).text(kind + ': ' + text).appendTo('#divMessages');
+            $('<div/>').addClass(kind).text(text).appendTo('#divMessages');
         }
         function forFocusingCursor() { $('#txtDate').focus(); }
         function SetDatatable() { $('#rptList').DataTable({ order: [], pageLength: 25 }); }
@@ -43,6 +43,7 @@
             $(input).autocomplete({ minLength: 0, source: 'Lookup.ashx?list=' + list, select: function (e, ui) { pick(ui.item); } });
         }
         function pageLoad() {
+            setFooterIds();
             $('#txtDate, #txtDateSearch, #txtEntryDate').datepicker({ dateFormat: 'dd/mm/yy' });
             lookup('#txtTailor', 'tailor', function (t) { $('#txtTailorActiveList').val(t.label); $('#txtTailorHideList').val(t.code); });
             lookup('#txtTailorSearch', 'tailor', function (t) { $('#txtTailorActiveListSearch').val(t.label); $('#txtTailorHideListSearch').val(t.code); });
@@ -54,7 +55,6 @@
             });
         }
         $(function () {
-            setFooterIds();
             var prm = Sys.WebForms.PageRequestManager.getInstance(), updatePanel = prm._updatePanel;
             // After a partial postback the ids are set before the response's scripts run.
             prm._updatePanel = function () { updatePanel.apply(this, arguments); setFooterIds(); };

@@ -114,9 +114,9 @@ Public Class PageTests
     End Sub
 
     ''' <summary>Saves a request with two items, the second left in the entry row; returns its Doc#.</summary>
-    Private Shared Function SaveRequest(page As PageClient, remarks As String) As Integer
+    Private Shared Function SaveRequest(page As PageClient, remarks As String, Optional refDate As String = "14/12/2026") As Integer
         Dim docNo = CInt(page.Value("txtDocNo"))
-        page.Fields("txtDate") = "14/12/2026"
+        page.Fields("txtDate") = refDate
         page.Fields("txtRemarks") = remarks
         AddItem(page, "Nurse Uniform", "I01", "4", "10")
         page.Click("cmdSave", New Dictionary(Of String, String) From {{"txtITEMS", "Patient Gown"}, {"txtITEMhideList", "I03"},
@@ -154,16 +154,20 @@ Public Class PageTests
     <Fact>
     Public Sub J8_SearchFindsByEachFilter()
         Dim page = NewRequest()
-        Dim docNo = SaveRequest(page, "")
+        page.Fields("txtTailor") = "Anna O'Neil"
+        page.Fields("txtTailorHideList") = "T02"
+        Dim other = SaveRequest(page, "", "13/12/2026")
+        PageClient.Scalar($"UPDATE ll_dressmakingreq_hdr SET dmrd_entrydate = '2020-01-01' WHERE dmrn_serial = {other}")
+        Dim docNo = SaveRequest(NewRequest(), "")
         page.Click("cmdSearch")
         Assert.Contains("SetDatatable();", page.Html)
         Assert.Contains($"lnkDocNo&#39;,&#39;&#39;)"">{docNo}</a>", page.Html)
+        Assert.Contains($">{other}</a>", page.Html)
         Assert.Matches(">150\.00</span>", page.Html)
-        Dim today = DateTime.Today.ToString("dd/MM/yyyy")
-        For Each criterion In {("txtDocNoSearch", CStr(docNo)), ("txtTailorSearch", "ravi"), ("txtDateSearch", "14/12/2026"), ("txtEntryDate", today)}
+        For Each criterion In {("txtDocNoSearch", CStr(docNo)), ("txtTailorSearch", "ravi"), ("txtDateSearch", "14/12/2026"), ("txtEntryDate", DateTime.Today.ToString("dd/MM/yyyy"))}
             page.Click("btnSearch", New Dictionary(Of String, String) From {{criterion.Item1, criterion.Item2}})
             Assert.Contains($">{docNo}</a>", page.Html)
-            Assert.DoesNotContain(">Anna O&#39;Neil<", page.Html)
+            Assert.DoesNotContain($">{other}</a>", page.Html)
             page.Fields(criterion.Item1) = ""
         Next
         page.Click("btnSearch", New Dictionary(Of String, String) From {{"txtDateSearch", "1/1"}})
@@ -179,7 +183,8 @@ Public Class PageTests
         Assert.Equal({"1 I01 4", "2 I03 3"}, Rows(page))
         Assert.Contains("$('#txtDate').attr('disabled', 'disabled');", page.Html)
         Assert.Contains("$('#txtTailor').attr('disabled', 'disabled');", page.Html)
-        Assert.Contains("id=""btnPrint""", page.Html)
+        ' J14: Print on a loaded request prints the page with the browser's print.
+        Assert.Contains("id=""btnPrint"" type=""button"" onclick=""window.print();""", page.Html)
         Assert.Contains("id=""cmdCancel""", page.Html)
     End Sub
 
@@ -213,6 +218,34 @@ Public Class PageTests
         Assert.Equal("", page.Value("txtRemarks"))
         page.Click("cmdSearch")
         Assert.Equal({"", "", ""}, {page.Value("txtDocNoSearch"), page.Value("txtDateSearch"), page.Value("txtEntryDate")})
+    End Sub
+
+    <Fact>
+    Public Sub J12_CancelWithMasterOrFreeTextReason()
+        For Each cancel In {("HO1", "ddlRemarks", "R02", "Tailor not available"), ("HO2", "txtCancellationRemark", "Tailor on leave", "Tailor on leave")}
+            Dim docNo = SaveRequest(NewRequest(), "")
+            Dim page As New PageClient("U02", cancel.Item1)
+            page.Open($"?DoctrNo={docNo}")
+            page.Click("CancelConfirm", New Dictionary(Of String, String) From {{cancel.Item2, cancel.Item3}})
+            Assert.Equal({"Informtion: Uniform Request Cancelled"}, page.Messages())
+            Assert.Contains("setTimeout(function(){window.parent.$('#CallingPageDiv').dialog('close');},5000);", page.Html)
+            Assert.Equal($"Y|U02|{cancel.Item4}", CStr(PageClient.Scalar($"SELECT dmrc_cancelled || '|' || dmrc_canceluser || '|' || dmrc_cancelremarks FROM ll_dressmakingreq_hdr WHERE dmrn_serial = {docNo}")))
+            page.Click("CancelConfirm")
+            Assert.Equal({"Warning: Unable to  Cancel  Uniform Request"}, page.Messages())
+            page.Open()
+            page.Click("cmdSearch")
+            page.Click("btnSearch", New Dictionary(Of String, String) From {{"txtDocNoSearch", CStr(docNo)}})
+            Assert.Equal({"Warning: No  data found."}, page.Messages())
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub J13_CloseClosesTheCallingDialog()
+        Dim page As New PageClient()
+        Assert.Contains("<div id=""CallingPageDiv""", page.Html)
+        page.Open()
+        page.Click("cmdClose")
+        Assert.Contains("window.parent.$('#CallingPageDiv').dialog('close');", page.Html)
     End Sub
 
     <Fact>
