@@ -21,7 +21,7 @@ psql_su -tc "SELECT 1 FROM pg_roles WHERE rolname = 'laundry'" | grep -q 1 ||
     psql_su -c "CREATE ROLE laundry LOGIN PASSWORD 'laundry'"
 psql_su -tc "SELECT 1 FROM pg_database WHERE datname = 'laundry'" | grep -q 1 ||
     psql_su -c "CREATE DATABASE laundry OWNER laundry"
-export PGPASSWORD=laundry
+export PGPASSWORD=laundry PGOPTIONS="-c client_min_messages=warning"
 psql -v ON_ERROR_STOP=1 -q -h 127.0.0.1 -U laundry laundry -f "$ROOT/db/schema.sql" -f "$ROOT/stubs/seed.sql"
 
 dotnet build "$ROOT/src/App.vbproj" -nologo -v q
