@@ -34,6 +34,14 @@ Public Class PageTests
             {"txtRequiredQTY", qty}, {"txtRowMaterialQty", raw}, {"txtTailoringRate", "150"}, {"hidPreparedQty", "2.5"}})
     End Function
 
+    ''' <summary>A new request whose list holds Nurse Uniform (I01, 4) and Patient Gown (I03, 3).</summary>
+    Private Shared Function WithTwoItems() As PageClient
+        Dim page = NewRequest()
+        AddItem(page, "Nurse Uniform", "I01", "4", "10")
+        AddItem(page, "Patient Gown", "I03", "3", "5")
+        Return page
+    End Function
+
     ''' <summary>The item rows as "SLno ItemCode RequiredQty".</summary>
     Private Shared Function Rows(page As PageClient) As List(Of String)
         Return Regex.Matches(page.Html, "name=""(rptItemSelection\$ctl\d+\$)hidSLno""[^>]*value=""([^""]*)""").
@@ -72,9 +80,7 @@ Public Class PageTests
 
     <Fact>
     Public Sub J3_EditChangesTheRowInPlace()
-        Dim page = NewRequest()
-        AddItem(page, "Nurse Uniform", "I01", "4", "10")
-        AddItem(page, "Patient Gown", "I03", "3", "5")
+        Dim page = WithTwoItems()
         page.Click("ctl01$lnkEdit")
         Assert.Equal({"Nurse Uniform", "4", "1"}, {page.Value("txtITEMS"), page.Value("txtRequiredQTY"), page.Value("hidFootItemSlno")})
         page.Click("imgAdd", New Dictionary(Of String, String) From {{"txtRequiredQTY", "7"}})
@@ -105,9 +111,7 @@ Public Class PageTests
 
     <Fact>
     Public Sub J6_ClearAllEmptiesTheList()
-        Dim page = NewRequest()
-        AddItem(page, "Nurse Uniform", "I01", "4", "10")
-        AddItem(page, "Patient Gown", "I03", "3", "5")
+        Dim page = WithTwoItems()
         page.Click("BTNforClear")
         Assert.Empty(Rows(page))
         Assert.NotNull(page.Value("txtITEMS"))
