@@ -6,7 +6,7 @@ Namespace Cylaza.Mediware.CAS.Core
         ''' <summary>Sends a request whose session holds no signed-in user to the sign-in page.</summary>
         Public Sub CheckSession()
             Dim context As HttpContext = HttpContext.Current
-            If context.Session Is Nothing OrElse context.Session("UserCode") Is Nothing Then
+            If context.Session("UserCode") Is Nothing Then
                 context.Response.Redirect(ConfigurationManager.AppSettings("LoginUrl"), True)
             End If
         End Sub
