@@ -52,37 +52,18 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' remarks and tailor as for a SQL literal; they are stored as typed.</summary>
         Public Function SaveLLdressMakingRequestTailor(ByVal hdr As LLdressMakingTailorRequestDtoHDR) As Boolean
             Using connection As NpgsqlConnection = Open(), transaction As NpgsqlTransaction = connection.BeginTransaction()
-                Dim command As New NpgsqlCommand("INSERT INTO LL_DRESSMAKINGREQ_HDR (DMRN_SERIAL, DMRN_REFNO, DMRD_REFDATE, DMRC_TLR_CODE, DMRC_REMARKS, DMRC_USER, DMRC_MHCODE) " &
-                                                 "VALUES (@no, @ref, @date, @tailor, @remarks, @user, @ho)", connection, transaction)
-                With command.Parameters
-                    .AddWithValue("no", CInt(hdr.SerialNo))
-                    .AddWithValue("ref", CInt(hdr.ReferenceNo))
-                    .AddWithValue("date", hdr.ReferenceDate.Date)
-                    .AddWithValue("tailor", hdr.Tailor.Replace("''", "'"))
-                    .AddWithValue("remarks", hdr.Remarks.Replace("''", "'"))
-                    .AddWithValue("user", If(hdr.User, ""))
-                    .AddWithValue("ho", If(hdr.MhCode, ""))
-                End With
-                command.ExecuteNonQuery()
+                Execute(connection, transaction, "INSERT INTO LL_DRESSMAKINGREQ_HDR (DMRN_SERIAL, DMRN_REFNO, DMRD_REFDATE, DMRC_TLR_CODE, DMRC_REMARKS, DMRC_USER, DMRC_MHCODE) " &
+                        "VALUES (@no, @ref, @date, @tailor, @remarks, @user, @ho)",
+                        "no", CInt(hdr.SerialNo), "ref", CInt(hdr.ReferenceNo), "date", hdr.ReferenceDate.Date, "tailor", hdr.Tailor.Replace("''", "'"),
+                        "remarks", hdr.Remarks.Replace("''", "'"), "user", If(hdr.User, ""), "ho", If(hdr.MhCode, ""))
                 For Each dtl As LLdressMakingTailorRequestDtoDTL In hdr.ItemList
-                    command = New NpgsqlCommand("INSERT INTO LL_DRESSMAKINGREQ_DTL (DRN_SERIAL, DRN_LISTINGNO, DRC_ITEM, DRN_QTY, DRC_TLR_CODE, DRN_REQPERITEM, DRN_TOTREQUIREMENT, DRC_MHCODE) " &
-                                                "VALUES (@no, @line, @item, @qty, @tailor, @per, @total, @ho)", connection, transaction)
-                    With command.Parameters
-                        .AddWithValue("no", CInt(dtl.SerialNo))
-                        .AddWithValue("line", CInt(dtl.ListingNo))
-                        .AddWithValue("item", dtl.Item)
-                        .AddWithValue("qty", CDec(dtl.RequestedQty))
-                        .AddWithValue("tailor", dtl.Tailor.Replace("''", "'"))
-                        .AddWithValue("per", CDec(dtl.DRN_REQPERITEM))
-                        .AddWithValue("total", CDec(dtl.DRN_TOTREQUIREMENT))
-                        .AddWithValue("ho", If(dtl.MhCode, ""))
-                    End With
-                    command.ExecuteNonQuery()
+                    Execute(connection, transaction, "INSERT INTO LL_DRESSMAKINGREQ_DTL (DRN_SERIAL, DRN_LISTINGNO, DRC_ITEM, DRN_QTY, DRC_TLR_CODE, DRN_REQPERITEM, DRN_TOTREQUIREMENT, DRC_MHCODE) " &
+                            "VALUES (@no, @line, @item, @qty, @tailor, @per, @total, @ho)",
+                            "no", CInt(dtl.SerialNo), "line", CInt(dtl.ListingNo), "item", dtl.Item, "qty", CDec(dtl.RequestedQty), "tailor", dtl.Tailor.Replace("''", "'"),
+                            "per", CDec(dtl.DRN_REQPERITEM), "total", CDec(dtl.DRN_TOTREQUIREMENT), "ho", If(dtl.MhCode, ""))
                 Next
-                command = New NpgsqlCommand("UPDATE LL_DOCNUMBER SET DOC_LASTNO = GREATEST(DOC_LASTNO, @no) WHERE DOC_TYPE = @type", connection, transaction)
-                command.Parameters.AddWithValue("no", CInt(hdr.SerialNo))
-                command.Parameters.AddWithValue("type", DressMakingDocType)
-                command.ExecuteNonQuery()
+                Execute(connection, transaction, "UPDATE LL_DOCNUMBER SET DOC_LASTNO = GREATEST(DOC_LASTNO, @no) WHERE DOC_TYPE = @type",
+                        "no", CInt(hdr.SerialNo), "type", DressMakingDocType)
                 transaction.Commit()
             End Using
             Return True
@@ -90,12 +71,10 @@ Namespace Cylaza.Mediware.CAS.Domain
 
         ''' <summary>Marks a request cancelled with the user and the reason; False when it is missing or already cancelled.</summary>
         Public Function CancelDressMakingRequestHDR(ByVal serialNo As Integer, ByVal userCode As String, ByVal remark As String) As Boolean
-            Using connection As NpgsqlConnection = Open(), command As New NpgsqlCommand("UPDATE LL_DRESSMAKINGREQ_HDR SET DMRC_CANCELLED = 'Y', DMRC_CANCELUSER = @user, " &
-                                                                                         "DMRC_CANCELREMARKS = @remark, DMRD_CANCELDATE = now() WHERE DMRN_SERIAL = @no AND DMRC_CANCELLED = 'N'", connection)
-                command.Parameters.AddWithValue("user", If(userCode, ""))
-                command.Parameters.AddWithValue("remark", If(remark, ""))
-                command.Parameters.AddWithValue("no", serialNo)
-                Return command.ExecuteNonQuery() > 0
+            Using connection As NpgsqlConnection = Open()
+                Return Execute(connection, Nothing, "UPDATE LL_DRESSMAKINGREQ_HDR SET DMRC_CANCELLED = 'Y', DMRC_CANCELUSER = @user, DMRC_CANCELREMARKS = @remark, " &
+                               "DMRD_CANCELDATE = now() WHERE DMRN_SERIAL = @no AND DMRC_CANCELLED = 'N'",
+                               "user", If(userCode, ""), "remark", If(remark, ""), "no", serialNo) > 0
             End Using
         End Function
 
