@@ -1,10 +1,10 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
-''' <summary>The jobs of ../shared/JOBS.md, each through the served page.</summary>
+''' <summary>What the page's users do, each through the served page.</summary>
 Public Class PageTests
 
     <Fact>
-    Public Sub J1_NewRequestShowsNextDocNoAndReasons()
+    Public Sub NewRequestShowsNextDocNoAndReasons()
         Dim expected = CInt(PageClient.Scalar("SELECT COALESCE(MAX(doc_lastno), 0) + 1 FROM ll_docnumber WHERE doc_type = 5"))
         Dim page As New PageClient()
         page.Open()
@@ -49,7 +49,7 @@ Public Class PageTests
     End Function
 
     <Fact>
-    Public Sub J2_AddItemWithLookupAndEachWarning()
+    Public Sub AddItemWithLookupAndEachWarning()
         Dim items = New HttpClient().GetStringAsync(PageClient.BaseUrl & "/src/Lookup.ashx?list=item&term=nurse").Result
         Assert.Equal("[{""label"":""Nurse Uniform"",""code"":""I01"",""rate"":150,""reqperitem"":2.5}]", items)
         Dim page As New PageClient()
@@ -79,7 +79,7 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub J3_EditChangesTheRowInPlace()
+    Public Sub EditChangesTheRowInPlace()
         Dim page = WithTwoItems()
         page.Click("ctl01$lnkEdit")
         Assert.Equal({"Nurse Uniform", "4", "1"}, {page.Value("txtITEMS"), page.Value("txtRequiredQTY"), page.Value("hidFootItemSlno")})
@@ -88,7 +88,7 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub J4_DeleteRenumbersTheRest()
+    Public Sub DeleteRenumbersTheRest()
         Dim page = NewRequest()
         AddItem(page, "Nurse Uniform", "I01", "4", "10")
         AddItem(page, "Doctor Coat", "I02", "2", "6")
@@ -98,7 +98,7 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub J5_ClearEntryRowBlanksItsBoxesAndKeepsRows()
+    Public Sub ClearEntryRowBlanksItsBoxesAndKeepsRows()
         Dim page = NewRequest()
         AddItem(page, "Nurse Uniform", "I01", "4", "10")
         page.Click("lnkClear", New Dictionary(Of String, String) From {{"txtITEMS", "Doctor Coat"}, {"txtRequiredQTY", "2"}})
@@ -110,7 +110,7 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub J6_ClearAllEmptiesTheList()
+    Public Sub ClearAllEmptiesTheList()
         Dim page = WithTwoItems()
         page.Click("BTNforClear")
         Assert.Empty(Rows(page))
@@ -129,7 +129,7 @@ Public Class PageTests
     End Function
 
     <Fact>
-    Public Sub J7_SaveStoresHeaderAndLinesAndResets()
+    Public Sub SaveStoresHeaderAndLinesAndResets()
         Dim page = NewRequest()
         Dim docNo = SaveRequest(page, "it's urgent")
         Assert.Equal({"Info: Data saved."}, page.Messages())
@@ -141,7 +141,7 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub J7_SaveRefusesBlankHeaderEmptyListAndBadDate()
+    Public Sub SaveRefusesBlankHeaderEmptyListAndBadDate()
         Dim stored = PageClient.Scalar("SELECT count(*) FROM ll_dressmakingreq_hdr")
         Dim page As New PageClient()
         page.Open()
@@ -156,7 +156,7 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub J8_SearchFindsByEachFilter()
+    Public Sub SearchFindsByEachFilter()
         Dim page = NewRequest()
         page.Fields("txtTailor") = "Anna O'Neil"
         page.Fields("txtTailorHideList") = "T02"
@@ -187,13 +187,13 @@ Public Class PageTests
         Assert.Equal({"1 I01 4", "2 I03 3"}, Rows(page))
         Assert.Contains("$('#txtDate').attr('disabled', 'disabled');", page.Html)
         Assert.Contains("$('#txtTailor').attr('disabled', 'disabled');", page.Html)
-        ' J14: Print on a loaded request prints the page with the browser's print.
+        ' Print on a loaded request prints the page with the browser's print.
         Assert.Contains("id=""btnPrint"" type=""button"" onclick=""window.print();""", page.Html)
         Assert.Contains("id=""cmdCancel""", page.Html)
     End Sub
 
     <Fact>
-    Public Sub J9_OpenFromSearchLoadsTheRequestLocked()
+    Public Sub OpenFromSearchLoadsTheRequestLocked()
         Dim page = NewRequest()
         Dim docNo = SaveRequest(page, "it's urgent")
         page.Click("cmdSearch")
@@ -204,7 +204,7 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub J10_OpenByAddressLoadsTheRequestLocked()
+    Public Sub OpenByAddressLoadsTheRequestLocked()
         Dim docNo = SaveRequest(NewRequest(), "it's urgent")
         Dim page As New PageClient()
         page.Open($"?DoctrNo={docNo}")
@@ -212,7 +212,7 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub J11_CloseSearchReturnsToEntryAndClearsFilters()
+    Public Sub CloseSearchReturnsToEntryAndClearsFilters()
         Dim page As New PageClient()
         page.Open()
         page.Click("cmdSearch", New Dictionary(Of String, String) From {{"txtRemarks", "note"}})
@@ -225,7 +225,7 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub J12_CancelWithMasterOrFreeTextReason()
+    Public Sub CancelWithMasterOrFreeTextReason()
         For Each cancel In {("HO1", "ddlRemarks", "R02", "Tailor not available"), ("HO2", "txtCancellationRemark", "Tailor on leave", "Tailor on leave")}
             Dim docNo = SaveRequest(NewRequest(), "")
             Dim page As New PageClient("U02", cancel.Item1)
@@ -244,7 +244,7 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub J13_CloseClosesTheCallingDialog()
+    Public Sub CloseClosesTheCallingDialog()
         Dim page As New PageClient()
         Assert.Contains("<div id=""CallingPageDiv""", page.Html)
         page.Open()
@@ -253,7 +253,7 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub J15_WithoutSessionRedirectsToSignIn()
+    Public Sub WithoutSessionRedirectsToSignIn()
         Dim response = New PageClient(Nothing).Open()
         Assert.Equal(HttpStatusCode.Found, response.StatusCode)
         Assert.EndsWith("/stubs/CallingPage.aspx", response.Headers.Location.OriginalString)
