@@ -58,7 +58,7 @@ Partial Class Laundry_DressMakingRequestTailor
 
     Public Sub GetParameters()
         Dim objLaundryBll As New LaundryBLL
-        Dim strResult As String = CStr(objLaundryBll.LoadParameterForLaundry(CStr(Session("HOCODE"))))
+        Dim strResult As String = objLaundryBll.LoadParameterForLaundry(CStr(Session("HOCODE")))
         hdnEnableCancelfromMaster.Value = strResult
         ' The cancellation-reason list is loaded for any parameter value other than "N".
         If Not (IsDBNull(hdnEnableCancelfromMaster.Value)) And hdnEnableCancelfromMaster.Value <> "N" Then
@@ -644,7 +644,7 @@ Partial Class Laundry_DressMakingRequestTailor
                 rptItemSelection.DataBind()
                 For intCount = 0 To rptItemSelection.Items.Count - 1
                     _HospitalDto = _HospitalBll.Retrieve(_criteria)(0)
-                    decimalCount = Convert.ToDecimal(_HospitalDto.HospitalDecimal)
+                    decimalCount = _HospitalDto.HospitalDecimal
                     ' The rate is formatted to the hospital's decimal count. For example, with
                     ' HospitalDecimal = 3, "12.5" becomes "12.500".
                     CType(rptItemSelection.Items(intCount).FindControl("TailoringRate"), Label).Text = FormatNumber(CType(rptItemSelection.Items(intCount).FindControl("TailoringRate"), Label).Text, Convert.ToInt32(decimalCount))
@@ -690,7 +690,7 @@ Partial Class Laundry_DressMakingRequestTailor
         End If
 
         ' The document number must be integer text, because Integer.Parse throws on anything else.
-        Dim IsCancel As Boolean = CBool(objBll.CancelDressMakingRequestHDR(Integer.Parse(Serial_NO), CStr(Session("UserCode")), remark))
+        Dim IsCancel As Boolean = objBll.CancelDressMakingRequestHDR(Integer.Parse(Serial_NO), CStr(Session("UserCode")), remark)
         If IsCancel = True Then
             ' The parent dialog closes 5000 ms after the message, so the user can read it first.
             _genFun.RunScript(Me, "ShowError('Informtion','Uniform Request Cancelled');setTimeout(function(){window.parent.$('#CallingPageDiv').dialog('close');},5000);", False)
@@ -752,7 +752,7 @@ Partial Class Laundry_DressMakingRequestTailor
                 rptList.DataBind()
                 For intCount = 0 To rptList.Items.Count - 1
                     _HospitalDto = _HospitalBll.Retrieve(_criteria)(0)
-                    decimalCount = Convert.ToDecimal(_HospitalDto.HospitalDecimal)
+                    decimalCount = _HospitalDto.HospitalDecimal
                     ' Same formatting as the item list: with 2 decimals, "7" becomes "7.00".
                     CType(rptList.Items(intCount).FindControl("Rate"), Label).Text = FormatNumber(CType(rptList.Items(intCount).FindControl("Rate"), Label).Text, Convert.ToInt32(decimalCount))
                 Next
