@@ -110,7 +110,7 @@ Partial Class Laundry_DressMakingRequestTailor
     Sub initializeDatas()
         Try
             Dim objLaundryBll As New LaundryBLL
-            Dim flgRepeater As Boolean = FillRepeater()
+            FillRepeater()
             ' Val followed by CStr turns a blank or non-numeric result into "0".
             txtDocNo.Value = CStr(Val(objLaundryBll.GetNextDocNoDressMakingRequestTailor(5)))
             ' The button text doubles as a flag: "NotDone" for an empty list, and "Done" once rows
@@ -167,20 +167,13 @@ Partial Class Laundry_DressMakingRequestTailor
 
             Dim dt As DataTable
             Dim dr As DataRow
-            Dim intSLno As Integer
-            Dim count As Integer = 0
-            Dim flgEntered As Boolean = False
             Dim blnStatusToSearchLoad As Boolean = False
-            Dim strCmndArgument As String
-            Dim currRow As RepeaterItem
             dt = New DataTable
             Dim slno As Integer = 0
-            Dim totalSlno As Integer = 0
 
             If txtTailor.Value = "" Then
                 RunScript("ShowError('Warning','Tailor Name cannot be blank');", False)
                 txtTailor.Focus()
-                flgEntered = True
                 Exit Sub
             End If
 
@@ -249,7 +242,6 @@ Partial Class Laundry_DressMakingRequestTailor
                             dr("TailoringRate") = Val(CType(.Items(i).FindControl("hidTailoringRate"), HtmlInputHidden).Value)
                             dr("RowMaterialQty") = Val(CType(.Items(i).FindControl("hidRowMaterialQty"), HtmlInputHidden).Value)
                             dr("PrepQuantity") = Val(CType(.Items(i).FindControl("hidPreparedQty"), HtmlInputHidden).Value)
-                            totalSlno = CInt(dr("SLno"))
                             dt.Rows.Add(dr)
                         Next
 
@@ -281,7 +273,6 @@ Partial Class Laundry_DressMakingRequestTailor
                     dr("TailoringRate") = Val(CType(newRow.FindControl("txtTailoringRate"), TextBox).Text)
                     dr("RowMaterialQty") = Val(CType(newRow.FindControl("txtRowMaterialQty"), TextBox).Text)
                     dr("PrepQuantity") = Val(CType(newRow.FindControl("hidPreparedQty"), HtmlInputHidden).Value)
-                    totalSlno = CInt(dr("SLno"))
 
                     ' A row updated in place in edit mode already belongs to dt. Only a new row
                     ' whose item code is absent gets added.
@@ -331,16 +322,12 @@ Partial Class Laundry_DressMakingRequestTailor
                     rptItemSelection.DataSource = dt
                     rptItemSelection.DataBind()
 
-                    Dim newRow As Control = rptItemSelection.Controls(rptItemSelection.Controls.Count - 1).Controls(0)
-
                     rptItemSelection.Controls(rptItemSelection.Controls.Count - 1).Controls(0).FindControl("txtITEMS").Focus()
                     RunScript("$('#rptItemSelection_txtITEMS').click();", False)
-                    newRow = Nothing
 
                 Case "EditRow"
                     'Edit
                     hdnMode.Value = "E"
-                    Dim objLaundryBll As New LaundryBLL()
                     With rptItemSelection
                         dt.Clear()
                         For i As Integer = 0 To rptItemSelection.Items.Count - 1
@@ -374,10 +361,8 @@ Partial Class Laundry_DressMakingRequestTailor
                     ' Only the footer inputs are blanked, on the client. Rows already listed are
                     ' untouched.
                     RunScript("$('#rptItemSelection_txtITEMS').val('');$('#rptItemSelection_txtRequiredQTY').val('');$('#rptItemSelection_txtRowMaterialQty').val('');$('#rptItemSelection_txtTailoringRate').val('');$('#rptItemSelection_txtITEMS').focus();", True)
-                    Dim newRow As Control = rptItemSelection.Controls(rptItemSelection.Controls.Count - 1).Controls(0)
                     rptItemSelection.Controls(rptItemSelection.Controls.Count - 1).Controls(0).FindControl("txtITEMS").Focus()
                     RunScript("$('#rptItemSelection_txtITEMS').click();", False)
-                    newRow = Nothing
             End Select
 
             RunScript("$('#rptItemSelection_txtTailoringRate').attr('disabled', 'disabled');", False)
@@ -431,7 +416,6 @@ Partial Class Laundry_DressMakingRequestTailor
 
             Dim flgSavedOrNot As Boolean
 
-            Dim dt As DataTable
             Dim refDate As DateTime
 
             Try
@@ -457,7 +441,6 @@ Partial Class Laundry_DressMakingRequestTailor
                     objDressMakingTailorDtlList = New List(Of LLdressMakingTailorRequestDtoDTL)
                     objLaundryBll = New LaundryBLL()
                     _genFun = New GenFunction()
-                    dt = New DataTable
                     flgSavedOrNot = False
 
                     If txtDate.Value <> "" Then
@@ -665,8 +648,7 @@ Partial Class Laundry_DressMakingRequestTailor
                 rptItemSelection.DataSource = Nothing
                 rptItemSelection.DataBind()
 
-                Dim flgFillingRepeater As Boolean
-                flgFillingRepeater = FillRepeater()
+                FillRepeater()
                 txtRemarks.Focus()
             Else
                 txtRemarks.Focus()
