@@ -259,9 +259,7 @@ Partial Class Laundry_DressMakingRequestTailor
                     ElseIf dt.Select("ItemCode='" & CType(newRow.FindControl("txtITEMhideList"), HtmlInputHidden).Value & "'").Count = 0 Then
                         dr = dt.NewRow()
                         slno += 1
-                        ' DataRow lookup by column name ignores case when no two columns differ
-                        ' only by case, so "SlNo" reaches the SLno column.
-                        dr("SlNo") = slno
+                        dr("SLno") = slno
                     Else
                         RunScript("ShowError('Warning','Item already added');", False)
                         CType(newRow.FindControl("txtITEMS"), TextBox).Focus()
@@ -424,10 +422,10 @@ Partial Class Laundry_DressMakingRequestTailor
                 ' checks, it only shows a warning, and the save continues with the rows already
                 ' listed.
                 If CType(rptItemSelection.Controls(rptItemSelection.Controls.Count - 1).Controls(0).FindControl("txtITEMS"), TextBox).Text <> "" Then
-                    Dim newRow As Control = rptItemSelection.Controls(rptItemSelection.Controls.Count - 1).Controls(0).FindControl("imgAdd")
-                    Dim args As New CommandEventArgs(CType(newRow, ImageButton).CommandName, CType(newRow, ImageButton).CommandArgument)
-                    Dim e2 As New RepeaterCommandEventArgs(CType(rptItemSelection.Controls(rptItemSelection.Controls.Count - 1), RepeaterItem), newRow, args)
-                    rptItemSelection_ItemCommand(newRow, e2)
+                    Dim imgAdd As Control = rptItemSelection.Controls(rptItemSelection.Controls.Count - 1).Controls(0).FindControl("imgAdd")
+                    Dim args As New CommandEventArgs(CType(imgAdd, ImageButton).CommandName, CType(imgAdd, ImageButton).CommandArgument)
+                    Dim e2 As New RepeaterCommandEventArgs(CType(rptItemSelection.Controls(rptItemSelection.Controls.Count - 1), RepeaterItem), imgAdd, args)
+                    rptItemSelection_ItemCommand(imgAdd, e2)
                 End If
 
                 ' validateHeader returns True when a check failed, so True means stop here. If
@@ -659,7 +657,7 @@ Partial Class Laundry_DressMakingRequestTailor
         End Try
     End Sub
 
-    Protected Sub CancelConfirm_ServerClick(sender As Object, e As EventArgs) Handles CancelConfirm.Click
+    Protected Sub CancelConfirm_Click(sender As Object, e As EventArgs) Handles CancelConfirm.Click
         Dim objBll As New LaundryBLL
         Dim Serial_NO As String = txtDocNo.Value
         Dim remark As String = ""
