@@ -112,7 +112,7 @@ Partial Class Laundry_DressMakingRequestTailor
             Dim objLaundryBll As New LaundryBLL
             FillRepeater()
             ' Val followed by CStr turns a blank or non-numeric result into "0".
-            txtDocNo.Value = CStr(Val(objLaundryBll.GetNextDocNoDressMakingRequestTailor(5)))
+            txtDocNo.Value = CStr(Val(objLaundryBll.GetNextDocNoDressMakingRequestTailor(LaundryBLL.DressMakingDocType)))
             ' The button text doubles as a flag: "NotDone" for an empty list, and "Done" once rows
             ' have been added.
             BTNforClear.Text = "NotDone"

@@ -6,7 +6,7 @@ Namespace Cylaza.Mediware.CAS.Domain
     Public Class LaundryBLL
 
         Private Const DressMakingRequestTailorHDR As String = "DressMakingRequestTailorHDR"
-        Private Const DressMakingDocType As Integer = 5
+        Public Const DressMakingDocType As Integer = 5
 
         ''' <summary>The HO's laundry parameter: "N" when cancellation reasons are typed instead of picked.</summary>
         Public Function LoadParameterForLaundry(ByVal hoCode As String) As String
